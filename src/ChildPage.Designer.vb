@@ -42,7 +42,7 @@ Partial Class ChildPage
         Me.lvRoot.Columns.Add("Date Added", 140, HorizontalAlignment.Left)
         Me.lvRootItemSorter = New ListViewItemComparer(0, SortOrder.None, ListViewItemComparer.ComparerMode.String)
         With Me.lvRootItemSorter
-            .Mode = New ListViewItemComparer.ComparerMode() {ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.DateTime}
+            .ColumnModes = New ListViewItemComparer.ComparerMode() {ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.DateTime}
         End With
         Me.lvRoot.ListViewItemSorter = lvRootItemSorter
         Me.Controls.AddRange(New Control() {Me.lvRoot})

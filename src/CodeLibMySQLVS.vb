@@ -87,7 +87,7 @@ Public Class CodeLibMySQLVS
                     ContentsWindow.Close(vsSaveChanges.vsSaveChangesNo)
                     Exit Sub
                 End If
-                strProvider = f.ConnectStr
+                strProvider = f.connString
                 f.Dispose()
             Else
                 strProvider = "DRIVER={MySQL ODBC 3.51 Driver};DATABASE=CodeLib;"
@@ -95,9 +95,9 @@ Public Class CodeLibMySQLVS
                 'add the rest of the credentials
                 strProvider &= "SERVER=" & objNodeList(0)("ServerName").InnerText & ";"
                 strProvider &= "UID=" & objNodeList(0)("UserName").InnerText & ";"
-                ' The stored password is decrypted with sPassKey before it goes into the
+                ' The stored password is decrypted with AppKey before it goes into the
                 ' connection string.
-                strProvider &= "PASSWORD=" & Decrypt(objNodeList(0)("Password").InnerText, sPassKey) & ";"
+                strProvider &= "PASSWORD=" & DecryptString(objNodeList(0)("Password").InnerText, AppKey) & ";"
                 ProfileName = objNodeList(0).Attributes("name").InnerText
             End If
         End With
@@ -116,7 +116,8 @@ Public Class CodeLibMySQLVS
     End Function
 
     Private Sub InitToolBar()
-        AddHandler _CodeLibViewer.TabPages.SelectedIndexChanged, AddressOf tcTabPages_SelectedIndexChanged
+        AddHandler _CodeLibViewer.tbRoot.SelectedIndexChanged, AddressOf tcTabPages_SelectedIndexChanged
+        AddHandler _CodeLibViewer.tbRoot.DoubleClick, AddressOf tcTabPages_DoubleClick
         'connect tbb
         tbbConnect.ImageIndex = imageList2.Images.AddStrip(ToBitmap("DBconnect"))
         tbbOpen.ImageIndex = imageList2.Images.AddStrip(ToBitmap("OpenFile"))
@@ -130,7 +131,7 @@ Public Class CodeLibMySQLVS
             _Syntax(i) = sm.Name
             i += 1
         Next
-        SetTextEditorProperties(_CodeLibViewer.teEditor)
+        SetTextEditorProperties(_CodeLibViewer.tacCode)
     End Sub
 
     Friend Shared Sub SetTextEditorProperties(ByVal EditorWindow As ICSharpCode.TextEditor.TextEditorControl)
@@ -183,13 +184,13 @@ Public Class CodeLibMySQLVS
             .AddRange(tnArr)
         End With
         If curTabPage Is Nothing = False Then
-            If Not curTabPage.tvObjectsView Is Nothing Then
-                curTabPage.tvObjectsView.Items.Clear()
-                curTabPage.tvObjectsView.Invalidate()
+            If Not curTabPage.lvRoot Is Nothing Then
+                curTabPage.lvRoot.Items.Clear()
+                curTabPage.lvRoot.Invalidate()
             End If
         End If
-        _CodeLibSearch.ObjectsListView.Items.Clear()
-        _CodeLibSearch.ObjectsListView.Invalidate()
+        _CodeLibSearch.lvSearch.Items.Clear()
+        _CodeLibSearch.lvSearch.Invalidate()
         strMDB = ""
         ShowSelectedItem()
     End Sub
@@ -202,7 +203,7 @@ Public Class CodeLibMySQLVS
         End If
         ' Val returns 0 for non-numeric text and reads leading digits ("3abc" gives 3), so a bad
         ' setting cannot throw here.
-        _CodeLibViewer.tcRoot.SelectedIndex = CInt(Val(TabPageTag))
+        _CodeLibViewer.tbContent.SelectedIndex = CInt(Val(TabPageTag))
     End Sub
 
     Public Shared Function Decompress(ByVal s As String) As String
@@ -226,15 +227,15 @@ Public Class CodeLibMySQLVS
     End Function
 
     Private Sub ClearControls()
-        _CodeLibViewer.txtNotes.Clear()
-        _CodeLibViewer.teEditor.Text = ""
-        _CodeLibViewer.lvFiles.Items.Clear()
-        _CodeLibViewer.lvFiles.Invalidate()
+        _CodeLibViewer.rtbNotes.Clear()
+        _CodeLibViewer.tacCode.Text = ""
+        _CodeLibViewer.lvFile.Items.Clear()
+        _CodeLibViewer.lvFile.Invalidate()
         fileLVI = Nothing
-        _CodeLibViewer.lvLinks.Items.Clear()
-        _CodeLibViewer.lvLinks.Invalidate()
-        _CodeLibViewer.lvRelated.Items.Clear()
-        _CodeLibViewer.lvRelated.Invalidate()
+        _CodeLibViewer.lvDependencies.Items.Clear()
+        _CodeLibViewer.lvDependencies.Invalidate()
+        _CodeLibViewer.lvChildParent.Items.Clear()
+        _CodeLibViewer.lvChildParent.Invalidate()
     End Sub
 
     Private Function CheckOdbcReader() As Boolean
@@ -355,6 +356,7 @@ Public Class CodeLibMySQLVS
             Next
             arrTables = Nothing
             If CBool(GetSetting(AppName, "Settings", "SaveState", "False")) Then
+                CheckSavedState()
                 sStateID = GetSetting(AppName, "Settings", "StateID_MySQL", "0").ToString
                 sStateDB = GetSetting(AppName, "Settings", "StateDB_MySQL", "").ToString
                 ' "0" with an empty DB is what the control writes on dispose when no item node was
@@ -368,7 +370,7 @@ Public Class CodeLibMySQLVS
                         prevMDB = strMDB
                         curTabPage = CType(collTabPages(sStateDB), ChildPage)
                         strMDB = curTabPage.Text
-                        tvCodeItems.SelectedNode = CType(curTabPage.collNodes(sStateID), TreeNode)
+                        tvCodeItems.SelectedNode = CType(curTabPage.CurNodeKeys(sStateID), TreeNode)
                     Catch ex As Exception
                         ' If the saved page or node no longer exists, the previous page and strMDB
                         ' are put back and the tree opens at the root.
@@ -398,20 +400,188 @@ Public Class CodeLibMySQLVS
 
     Private Sub tcTabPages_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' -1 means no tab pages are left, so the tree goes back to just the root.
-        If _CodeLibViewer.TabPages.SelectedIndex = -1 Then
+        If _CodeLibViewer.tbRoot.SelectedIndex = -1 Then
             InitTreeView()
         Else
             ' curTabPage is only looked up again when the tab really changed or the page has no
             ' list view yet. The tab text is the key in collTabPages.
-            If curTabPage.tvObjectsView Is Nothing OrElse Not tbRootSelectedIndex = _CodeLibViewer.TabPages.SelectedIndex Then
-                tbRootSelectedIndex = _CodeLibViewer.TabPages.SelectedIndex
+            If curTabPage.lvRoot Is Nothing OrElse Not tbRootSelectedIndex = _CodeLibViewer.tbRoot.SelectedIndex Then
+                tbRootSelectedIndex = _CodeLibViewer.tbRoot.SelectedIndex
                 Try
-                    curTabPage = CType(collTabPages(_CodeLibViewer.TabPages.TabPages(tbRootSelectedIndex).Text), ChildPage)
+                    curTabPage = CType(collTabPages(_CodeLibViewer.tbRoot.TabPages(tbRootSelectedIndex).Text), ChildPage)
                 Catch ex As Exception
                 End Try
                 strMDB = curTabPage.Text
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Opens a code table as a tree branch and a page. A table already open only has its page
+    ''' selected, and False is returned.
+    ''' </summary>
+    Public Function Open(ByVal sTable As String, ByVal bSetOpen As Boolean) As Boolean
+        If collTabPages.Contains(sTable) Then
+            _CodeLibViewer.tbRoot.SelectedTab = CType(collTabPages(sTable), ChildPage)
+            Return False
+        End If
+        Dim cTabPage As New ChildPage(Me)
+        cTabPage.Text = sTable
+        ' curTabPage is set before the page is added, since adding it can raise
+        ' tcTabPages_SelectedIndexChanged, which reads it.
+        curTabPage = cTabPage
+        strMDB = sTable
+        collTabPages.Add(cTabPage, sTable)
+        _CodeLibViewer.tbRoot.TabPages.Add(cTabPage)
+
+        Dim tnTable As New TreeNode(sTable, 0, 0)
+        tnTable.Tag = BeginNodeTag
+        tvCodeItems.Nodes(0).Nodes.Add(tnTable)
+
+        ' Every node is made first, so a child can be hung under a parent read after it.
+        Dim arrRows As New ArrayList
+        OdbcComm = New Odbc.OdbcCommand("SELECT `ID`, `ParentID`, `Description`, `bChild`, `DateAdded`, `Password` FROM `Items" & sTable & "` WHERE `bDelete` = 0", OdbcConn)
+        Try
+            OdbcReader = OdbcComm.ExecuteReader
+            While OdbcReader.Read
+                Dim rowNode As New TreeNode(OdbcReader("Description").ToString)
+                rowNode.Tag = CInt(OdbcReader("ID"))
+                If CBool(OdbcReader("bChild")) Then
+                    rowNode.ImageIndex = 5
+                    rowNode.SelectedImageIndex = 6
+                Else
+                    rowNode.ImageIndex = 3
+                    rowNode.SelectedImageIndex = 3
+                End If
+                cTabPage.CurNodeKeys.Add(rowNode, CStr(rowNode.Tag))
+                If OdbcReader("Password").ToString <> "" Then cTabPage.arrNodePass.Add(CInt(rowNode.Tag))
+                arrRows.Add(New Object() {rowNode, CInt(OdbcReader("ParentID")), CBool(OdbcReader("bChild")), OdbcReader("DateAdded").ToString})
+            End While
+            OdbcReader.Close()
+        Catch ex As Exception
+            MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+        OdbcComm.Dispose()
+        cTabPage.lvRoot.BeginUpdate()
+        For Each row As Object() In arrRows
+            Dim sParent As String = CStr(row(1))
+            If CInt(row(1)) <> BeginNodeTag AndAlso cTabPage.CurNodeKeys.Contains(sParent) Then
+                CType(cTabPage.CurNodeKeys(sParent), TreeNode).Nodes.Add(CType(row(0), TreeNode))
+            Else
+                tnTable.Nodes.Add(CType(row(0), TreeNode))
+            End If
+        Next
+        For Each row As Object() In arrRows
+            FillChildNode(cTabPage, CType(row(0), TreeNode), CBool(row(2)), CStr(row(3)))
+        Next
+        cTabPage.lvRoot.EndUpdate()
+
+        If bSetOpen Then
+            OdbcComm = New Odbc.OdbcCommand("UPDATE `CodeTable` SET `bCheck` = 1, `LastOpenTime` = ? WHERE `TableName` = ?", OdbcConn)
+            OdbcComm.Parameters.AddWithValue("LastOpenTime", Date.Now)
+            OdbcComm.Parameters.AddWithValue("TableName", sTable)
+            OdbcComm.ExecuteNonQuery()
+            OdbcComm.Dispose()
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Closes the current page when bCurrent is set or sTable is empty, else the page named
+    ''' sTable. bSetClosed clears the table's bCheck, so it is not opened at the next start.
+    ''' </summary>
+    Public Sub Close(ByVal bSetClosed As Boolean, ByVal sTable As String, ByVal bCurrent As Boolean)
+        Dim cTabPage As ChildPage
+        If bCurrent OrElse sTable = "" Then
+            cTabPage = curTabPage
+        Else
+            cTabPage = CType(collTabPages(sTable), ChildPage)
+        End If
+        sTable = cTabPage.Text
+        For Each tnTable As TreeNode In tvCodeItems.Nodes(0).Nodes
+            If tnTable.Text = sTable Then
+                tnTable.Remove()
+                Exit For
+            End If
+        Next
+        RemoveInvalid(sTable)
+        collTabPages.Remove(sTable)
+        _CodeLibViewer.tbRoot.TabPages.Remove(cTabPage)
+        If bSetClosed Then
+            OdbcComm = New Odbc.OdbcCommand("UPDATE `CodeTable` SET `bCheck` = 0 WHERE `TableName` = ?", OdbcConn)
+            OdbcComm.Parameters.AddWithValue("TableName", sTable)
+            OdbcComm.ExecuteNonQuery()
+            OdbcComm.Dispose()
+        End If
+        ' Another open page becomes current; with none left the tree is reset.
+        tbRootSelectedIndex = -1
+        tcTabPages_SelectedIndexChanged(Me, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected node: the table pages for the root or a table node, else the item's
+    ''' notes, code, files, dependencies and child nodes.
+    ''' </summary>
+    Private Sub ShowSelectedItem()
+        Dim tnSelected As TreeNode = tvCodeItems.SelectedNode
+        If tnSelected Is Nothing Then
+            ClearControls()
+            PrevNodeTag = -1
+            Exit Sub
+        End If
+        If tnSelected.Tag Is Nothing Then
+            ShowPanel("tbRoot")
+            Exit Sub
+        End If
+        ' The root node's text is the profile caption, so the second path part is the table.
+        curTabPage = CType(collTabPages(Split(tnSelected.FullPath, "\")(1)), ChildPage)
+        strMDB = curTabPage.Text
+        Dim nodeID As Integer = CInt(tnSelected.Tag)
+        If nodeID = BeginNodeTag Then
+            _CodeLibViewer.tbRoot.SelectedTab = curTabPage
+            ShowPanel("tbRoot")
+            Exit Sub
+        End If
+        If Not (nodeID = PrevNodeTag AndAlso strMDB = PrevNodeDB) Then
+            ClearControls()
+            PrevNodeTag = nodeID
+            PrevNodeDB = strMDB
+            Try
+                OdbcComm = New Odbc.OdbcCommand("SELECT `NotesText`, `Code` FROM `Items" & strMDB & "` WHERE `ID` = ?", OdbcConn)
+                OdbcComm.Parameters.AddWithValue("ID", nodeID)
+                OdbcReader = OdbcComm.ExecuteReader
+                If OdbcReader.Read Then
+                    _CodeLibViewer.rtbNotes.Text = OdbcReader("NotesText").ToString
+                    _CodeLibViewer.tacCode.Text = OdbcReader("Code").ToString
+                End If
+                OdbcReader.Close()
+                OdbcComm.Dispose()
+
+                OdbcComm = New Odbc.OdbcCommand("SELECT `ID`, `FileName`, `Modified`, `DateAdded`, `FileSize` FROM `Files" & strMDB & "` WHERE `ItemID` = ?", OdbcConn)
+                OdbcComm.Parameters.AddWithValue("ItemID", nodeID)
+                OdbcReader = OdbcComm.ExecuteReader
+                While OdbcReader.Read
+                    AddToFLV(OdbcReader("FileName").ToString, CInt(OdbcReader("ID")), OdbcReader("Modified").ToString, OdbcReader("DateAdded").ToString, CLng(OdbcReader("FileSize")))
+                End While
+                OdbcReader.Close()
+                OdbcComm.Dispose()
+
+                OdbcComm = New Odbc.OdbcCommand("SELECT b.`ID`, b.`Description` FROM `Links" & strMDB & "` a INNER JOIN `Items" & strMDB & "` b ON b.`ID` = a.`LinkID` WHERE a.`ItemID` = ?", OdbcConn)
+                OdbcComm.Parameters.AddWithValue("ItemID", nodeID)
+                OdbcReader = OdbcComm.ExecuteReader
+                While OdbcReader.Read
+                    _CodeLibViewer.lvDependencies.Items.Add(OdbcReader("Description").ToString).Tag = CInt(OdbcReader("ID"))
+                End While
+                OdbcReader.Close()
+                OdbcComm.Dispose()
+            Catch ex As Exception
+                MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Try
+            For Each tnChild As TreeNode In tnSelected.Nodes
+                AddFileToLV(tnChild.Text, CInt(tnChild.Tag))
+            Next
+        End If
+        ShowPanel("tbContent")
     End Sub
 
     Private Sub ShowPanel(ByVal cmd As String)
@@ -420,15 +590,15 @@ Public Class CodeLibMySQLVS
         Select Case cmd
             Case "panelMain"
             Case "tbRoot"
-                _CodeLibViewer.tcRoot.Visible = False
-                _CodeLibViewer.TabPages.Visible = True
+                _CodeLibViewer.tbContent.Visible = False
+                _CodeLibViewer.tbRoot.Visible = True
             Case "tbContent"
-                _CodeLibViewer.TabPages.Visible = False
-                _CodeLibViewer.tcRoot.Visible = True
+                _CodeLibViewer.tbRoot.Visible = False
+                _CodeLibViewer.tbContent.Visible = True
         End Select
     End Sub
 
-    Private Sub NodeLoadedHandler(ByVal sender As Object, ByVal e As TreeViewCancelEventArgs)
+    Private Sub NodeLoadedHandler(ByVal sender As Object, ByVal e As TreeViewCancelEventArgs) Handles tvCodeItems.BeforeExpand, tvCodeItems.BeforeSelect
         ' A path with no separator is the root node, which is never protected.
         If Not e.Node.FullPath.IndexOf("\") = -1 Then
             'check if node is password protected
@@ -448,13 +618,13 @@ Public Class CodeLibMySQLVS
                                 'check if password is correct
                                 Dim frm As New frmPassword(frmPassword.Mode.CheckPass)
                                 frm.Text = "Node Password Protection"
-                                frm.lblMessage.Text = "Node '" & e.Node.Text & "' is password protected."
+                                frm.lblMsg.Text = "Node '" & e.Node.Text & "' is password protected."
                                 If frm.ShowDialog() = DialogResult.OK Then
                                     ' The stored password is compared in encrypted form. A Nothing
                                     ' scalar means no row matched the ID and password. nodeID is
                                     ' an Integer, so only digits are joined into the SQL.
                                     OdbcComm = New Odbc.OdbcCommand("SELECT Description FROM `Items" & cNode.Text & "` WHERE `ID`=" & nodeID & " AND `Password`=?", OdbcConn)
-                                    OdbcComm.Parameters.AddWithValue("Password", Encrypt(frm.txtPassword.Text.Trim, sPassKey))
+                                    OdbcComm.Parameters.AddWithValue("Password", EncryptString(frm.tbNew.Text.Trim, AppKey))
                                     If OdbcComm.ExecuteScalar Is Nothing Then
                                         e.Cancel = True
                                         MessageBox.Show("'" & e.Node.Text & "' Password is incorrect.", "Node Password Protection", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -480,7 +650,7 @@ Public Class CodeLibMySQLVS
         End If
     End Sub
 
-    Private Sub NodeAfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub NodeAfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvCodeItems.AfterSelect
         ShowSelectedItem()
         tvCodeItems.Select()
     End Sub
@@ -490,7 +660,7 @@ Public Class CodeLibMySQLVS
     ''' (14), Tag 0 uses 0, a node with no children uses 5 and 6 when selected, and a parent uses 3
     ''' when closed.
     ''' </summary>
-    Private Sub NodeExpandedClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub NodeExpandedClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvCodeItems.AfterCollapse
         If e.Node.Tag Is Nothing Then
             e.Node.ImageIndex = 14
             e.Node.SelectedImageIndex = 14
@@ -506,7 +676,7 @@ Public Class CodeLibMySQLVS
         End If
     End Sub
 
-    Private Sub NodeExpandedOpen(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub NodeExpandedOpen(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvCodeItems.AfterExpand
         If e.Node.Tag Is Nothing Then
             e.Node.ImageIndex = 14
             e.Node.SelectedImageIndex = 14
@@ -523,7 +693,7 @@ Public Class CodeLibMySQLVS
         End If
     End Sub
 
-    Private Sub OdbcReaderKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub OdbcReaderKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tvCodeItems.KeyDown
         Select Case e.KeyCode
             Case Keys.Up, Keys.Down, Keys.PageUp, Keys.PageDown, Keys.Home, Keys.End
                 ' While a search is running, navigation keys are swallowed so the list is not
@@ -535,7 +705,7 @@ Public Class CodeLibMySQLVS
 
     Private Sub FillChildNode(ByVal cTabPage As ChildPage, ByVal rowNode As TreeNode, ByVal boolGotImage As Boolean, ByVal sObjDesc As String)
         'add subitems
-        Dim lvi As ListViewItem = cTabPage.tvObjectsView.Items.Add(rowNode.Text)
+        Dim lvi As ListViewItem = cTabPage.lvRoot.Items.Add(rowNode.Text)
         With lvi
             .Tag = rowNode.Tag
             If boolGotImage Then
@@ -566,13 +736,13 @@ Public Class CodeLibMySQLVS
     End Sub
 
     Private Sub AddFileToLV(ByVal sFileName As String, ByVal iObjID As Integer)
-        With _CodeLibViewer.lvRelated.Items.Add(sFileName)
+        With _CodeLibViewer.lvChildParent.Items.Add(sFileName)
             .Tag = iObjID
         End With
     End Sub
 
     Private Sub AddToFLV(ByVal sFileName As String, ByVal iObjID As Integer, ByVal sObjType As String, ByVal sObjDate As String, ByVal lObjSize As Long)
-        fileLVI = _CodeLibViewer.lvFiles.Items.Add(sFileName)
+        fileLVI = _CodeLibViewer.lvFile.Items.Add(sFileName)
         With fileLVI
             .SubItems.Add(sObjType)
             .SubItems.Add(sObjDate)
@@ -595,9 +765,9 @@ Public Class CodeLibMySQLVS
         ' one place. With [A, X, B] and X removed, B is checked at index 1. The loop bound is the
         ' original count, and each pass either removes or advances once, so every item is visited
         ' exactly once.
-        For iLVSCount As Integer = 0 To (Me._CodeLibSearch.ObjectsListView.Items.Count - 1)
-            If Me._CodeLibSearch.ObjectsListView.Items(iCount).SubItems(1).Text = sInvalidListName Then
-                Me._CodeLibSearch.ObjectsListView.Items(iCount).Remove()
+        For iLVSCount As Integer = 0 To (Me._CodeLibSearch.lvSearch.Items.Count - 1)
+            If Me._CodeLibSearch.lvSearch.Items(iCount).SubItems(1).Text = sInvalidListName Then
+                Me._CodeLibSearch.lvSearch.Items(iCount).Remove()
             Else
                 'go to next item
                 iCount += 1
@@ -608,36 +778,36 @@ Public Class CodeLibMySQLVS
 
     Private Sub UpdateTablePages(ByVal tvNode As TreeNode)
         Dim bIsChild As Boolean
-        curTabPage.tvObjectsView.BeginUpdate()
-        For lviCollCount As Integer = 0 To (curTabPage.tvObjectsView.Items.Count - 1)
-            If curTabPage.tvObjectsView.Items(lviCollCount).Tag.ToString = tvNode.Tag.ToString Then
-                Dim strObjDesc As String = curTabPage.tvObjectsView.Items(lviCollCount).SubItems(2).Text
+        curTabPage.lvRoot.BeginUpdate()
+        For lviCollCount As Integer = 0 To (curTabPage.lvRoot.Items.Count - 1)
+            If curTabPage.lvRoot.Items(lviCollCount).Tag.ToString = tvNode.Tag.ToString Then
+                Dim strObjDesc As String = curTabPage.lvRoot.Items(lviCollCount).SubItems(2).Text
                 'check if list item is a child
-                If curTabPage.tvObjectsView.Items(lviCollCount).ImageIndex = 5 Then
+                If curTabPage.lvRoot.Items(lviCollCount).ImageIndex = 5 Then
                     bIsChild = True
                 End If
                 ' The replacement item is added at the end of the list, keeping the old
                 ' description and child flag.
-                curTabPage.tvObjectsView.Items(lviCollCount).Remove()
+                curTabPage.lvRoot.Items(lviCollCount).Remove()
                 FillChildNode(curTabPage, tvNode, bIsChild, strObjDesc)
                 Exit For
             End If
         Next
-        curTabPage.tvObjectsView.EndUpdate()
+        curTabPage.lvRoot.EndUpdate()
     End Sub
 
-    Private Sub g_TreeViewItemDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub g_TreeViewItemDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibSearch.lvDoubleClick
         If CType(sender, ListView).Focused Then
             With CType(sender, ListView).FocusedItem
                 If Not .SubItems(1).Text = strMDB Then
                     ' SubItems(1) holds the table name (the search type column), so the page is
-                    ' switched before the node lookup. collNodes is keyed by the item ID as a
+                    ' switched before the node lookup. CurNodeKeys is keyed by the item ID as a
                     ' string.
                     curTabPage = CType(collTabPages(.SubItems(1).Text), ChildPage)
                     strMDB = curTabPage.Text
                 End If
                 Try
-                    tvCodeItems.SelectedNode = CType(curTabPage.collNodes(CStr(.Tag)), TreeNode)
+                    tvCodeItems.SelectedNode = CType(curTabPage.CurNodeKeys(CStr(.Tag)), TreeNode)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
@@ -646,7 +816,7 @@ Public Class CodeLibMySQLVS
     End Sub
 
     Private Sub _CodeLibViewer_lvDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibViewer.lvDoubleClick
-        tvCodeItems.SelectedNode = CType(curTabPage.collNodes(CStr(CType(sender, ListView).SelectedItems(0).Tag)), TreeNode)
+        tvCodeItems.SelectedNode = CType(curTabPage.CurNodeKeys(CStr(CType(sender, ListView).SelectedItems(0).Tag)), TreeNode)
     End Sub
 
     Private Sub toolBar_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick
@@ -670,10 +840,10 @@ Public Class CodeLibMySQLVS
         End If
         Dim frm As New frmOpen
         Dim bOpened As Boolean
-        frm.tvOpenTables.SmallImageList = imageList2
+        frm.ListView1.SmallImageList = imageList2
         frm.ShowDialog()
-        For w As Integer = 0 To (frm.openServers.Count - 1)
-            bOpened = Me.Open(frm.openServers(w).ToString, True)
+        For w As Integer = 0 To (frm.ReturnValues.Count - 1)
+            bOpened = Me.Open(frm.ReturnValues(w).ToString, True)
         Next
         frm.Dispose()
     End Sub
@@ -704,7 +874,7 @@ Public Class CodeLibMySQLVS
             Next
             ' The old connection is closed before the new provider string replaces it.
             If Not OdbcConn Is Nothing Then OdbcConn.Close()
-            strProvider = frm.ConnectStr
+            strProvider = frm.connString
             InitTreeView()
             LoadTables()
         End If
@@ -755,9 +925,9 @@ Public Class CodeLibMySQLVS
                 End If
             End With
             iResult = 0
-            Me._CodeLibSearch.ObjectsListView.Items.Clear()
-            Me._CodeLibSearch.ObjectsListView.Invalidate()
-            Me._CodeLibSearch.ObjectsListView.BeginUpdate()
+            Me._CodeLibSearch.lvSearch.Items.Clear()
+            Me._CodeLibSearch.lvSearch.Invalidate()
+            Me._CodeLibSearch.lvSearch.BeginUpdate()
             'search for object
             iCount = 1
             For Each sTable In arrLst
@@ -783,7 +953,7 @@ Public Class CodeLibMySQLVS
                     While OdbcReader.Read
                         ' In search results the third column shows DateAdded, and the second shows
                         ' the table name that double-click relies on.
-                        AddToTView(Me._CodeLibSearch.ObjectsListView, OdbcReader("Description").ToString, sTable, OdbcReader("DateAdded").ToString, CInt(OdbcReader("ID")), CBool(OdbcReader("bChild")))
+                        AddToTView(Me._CodeLibSearch.lvSearch, OdbcReader("Description").ToString, sTable, OdbcReader("DateAdded").ToString, CInt(OdbcReader("ID")), CBool(OdbcReader("bChild")))
                         iResult += 1
                     End While
                 Catch ex As Exception
@@ -800,7 +970,7 @@ Public Class CodeLibMySQLVS
                 Caption = Caption.Substring(0, 50) & "..."
             End If
             SearchWindow.Caption = Caption
-            Me._CodeLibSearch.ObjectsListView.EndUpdate()
+            Me._CodeLibSearch.lvSearch.EndUpdate()
             cbSearch.Focus()
             'reset statusbar progress bar
             applicationObject.StatusBar.Progress(False, String.Empty, 0, 0)

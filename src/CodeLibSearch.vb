@@ -40,7 +40,7 @@
 
     Private Sub lvSearch_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvSearch.ColumnClick
         Me.Cursor = Cursors.WaitCursor
-        Me.lvSearchItemSorter.ColumnToSort = e.Column
+        Me.lvSearchItemSorter.SortColumn = e.Column
         Me.lvSearch.Sort()
         Me.lvSearchPrevSortColumn = e.Column
         Me.Cursor = Cursors.Default

@@ -15,11 +15,24 @@ Public Class CodeLibViewer
     Private lvFilePrevSortColumn As Integer
     Private frmFind As frmFind
 
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        'Add any initialization after the InitializeComponent() call
+        lvFileItemSorter = New ListViewItemComparer
+        Me.lvFile.ListViewItemSorter = lvFileItemSorter
+        ' The keys typed in the code pane arrive at its text area, not at the control.
+        AddHandler tacCode.ActiveTextAreaControl.TextArea.KeyDown, AddressOf tacCode_KeyDown
+    End Sub
+
     Private Sub lvDoubleClick_InvokeEvent(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvChildParent.DoubleClick
         RaiseEvent lvDoubleClick(sender, e)
     End Sub
 
-    Private Sub miExport_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub miExport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miExport.Click
         Dim selCount As Integer
         selCount = lvFile.SelectedItems.Count
         Select Case selCount
@@ -271,11 +284,11 @@ Public Class CodeLibViewer
         End If
     End Sub
 
-    Private Sub miNotesCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub miNotesCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miNotesCopy.Click
         rtbNotes.Copy()
     End Sub
 
-    Private Sub miNotesSelectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub miNotesSelectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miNotesSelectAll.Click
         rtbNotes.SelectAll()
     End Sub
 
@@ -291,7 +304,7 @@ Public Class CodeLibViewer
         End Try
     End Sub
 
-    Private Sub miCodeSelectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub miCodeSelectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miCodeSelectAll.Click
         Dim cht As ICSharpCode.TextEditor.TextAreaClipboardHandler
         Try
             cht = New ICSharpCode.TextEditor.TextAreaClipboardHandler(tacCode.ActiveTextAreaControl.TextArea)
@@ -355,13 +368,13 @@ Public Class CodeLibViewer
     End Sub
 
     Private Sub lvFile_ColumnClick(ByVal sender As Object, ByVal e As _
-          System.Windows.Forms.ColumnClickEventArgs)
+          System.Windows.Forms.ColumnClickEventArgs) Handles lvFile.ColumnClick
 
         Cursor = Cursors.WaitCursor
 
         ' Set the ListViewItemComparer to sort on the picked column.
         With lvFileItemSorter
-            .Column = e.Column
+            .SortColumn = e.Column
         End With
 
         ' Perform the sort with these new sort options.
@@ -372,7 +385,7 @@ Public Class CodeLibViewer
         Cursor = Cursors.Default
     End Sub
 
-    Private Sub rtbNotes_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub rtbNotes_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles rtbNotes.KeyDown
         If (e.Control) Then
             If e.KeyCode = Keys.F Then
                 rtbNotes.Focus()

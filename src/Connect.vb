@@ -18,10 +18,10 @@ Public Class ImageConverter
         MyBase.New("63109182-966B-4e3c-A8B2-8BC4A88D221C")
     End Sub
     Public Shared Function PictureDispToImage(ByVal disp As stdole.IPictureDisp) As Image
-        ImageConverter.PictureDispToImage = AxHost.GetPictureFromIPicture(disp)
+        PictureDispToImage = AxHost.GetPictureFromIPicture(disp)
     End Function
     Public Shared Function ImageToPictureDisp(ByVal img As Image) As stdole.IPictureDisp
-        ImageConverter.ImageToPictureDisp = CType(AxHost.GetIPictureDispFromPicture(img), stdole.IPictureDisp)
+        ImageToPictureDisp = CType(AxHost.GetIPictureDispFromPicture(img), stdole.IPictureDisp)
     End Function
 
 End Class
@@ -209,7 +209,7 @@ End Class
 
                                 ContentsWindow.Visible = True
 
-                                _CodeLibMySQLVS.CodeLibMySQLVS_Load()
+                                _CodeLibMySQLVS.InitControls()
                             Catch notImplEx As NotImplementedException
                                 If Not createFail Then
                                     createFail = True

@@ -20,18 +20,18 @@ Public Class frmConnMgr
     End Property
 
 #Region "event handlers"
-    Private Sub btnNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNew.Click
         Dim cf As New frmConn
         If cf.ShowDialog = DialogResult.OK Then
-            loadListview(cf.txtProfileName)
+            loadListview(cf.ProfileName)
         End If
     End Sub
 
-    Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdit.Click
         Dim ObjSub As ListViewItem.ListViewSubItemCollection = ListView1.SelectedItems.Item(0).SubItems
         Dim CF As New frmConn(ObjSub(0).Text)
         If CF.ShowDialog = DialogResult.OK Then
-            loadListview(CF.txtProfileName)
+            loadListview(CF.ProfileName)
         End If
 
     End Sub
@@ -136,7 +136,7 @@ Nextn:
         Return "concat('" & value.Replace("'", "', ""'"", '") & "')"
     End Function
 
-    Private Sub btnDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub btnDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         Dim msg As String
         Dim Response As DialogResult
         msg = "Are you sure you want to delete " & Chr(13) & Chr(10)
@@ -159,14 +159,14 @@ Nextn:
 skipdel:
     End Sub
 
-    Private Sub btnOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOpen.Click
         With ListView1.SelectedItems.Item(0).SubItems
             objNodeList = objNode.SelectNodes("/CodeLib/ConnectionProfileList/item" & "[@name=" & QuoteXPath(.Item(0).Text) & "]")
             If objNodeList.Count > 0 Then
                 _connString = "DRIVER={MySQL ODBC 3.51 Driver};DATABASE=CodeLib;"
                 _connString += "SERVER=" & objNodeList(0)("ServerName").InnerText & ";"
                 _connString += "UID=" & objNodeList(0)("UserName").InnerText & ";"
-                _connString += "PASSWORD=" & decryptor(objNodeList(0)("Password").InnerText, e64) & ";"
+                _connString += "PASSWORD=" & DecryptString(objNodeList(0)("Password").InnerText, AppKey) & ";"
                 _connString += "OPTION=2091;"
                 ProfileName = objNodeList(0).Attributes("name").InnerText
                 Me.DialogResult = DialogResult.OK
@@ -178,7 +178,7 @@ skipdel:
         btnOpen_Click(Me, Nothing)
     End Sub
 
-    Private Sub btnDefault_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub btnDefault_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDefault.Click
         'toggle the default flag of the selected profile and clear all the others
         objNodeList = objNode.SelectNodes("/CodeLib/ConnectionProfileList/item")
         For i As Integer = 0 To objNodeList.Count - 1

@@ -75,7 +75,7 @@ Public Class frmFind
 
     End Sub
 
-    Private Sub cmdFindNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdFindNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFind.Click
         If txtFind.Text = "" Then
             MessageBox.Show("You must type in the text you want to find.", "Find?", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
@@ -97,7 +97,7 @@ Public Class frmFind
         End If
     End Sub
 
-    Private Sub btnReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReplace.Click
 
         If txtFind.Text = "" Then
             MessageBox.Show("You must type in the text you want to find.", "Find?", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -159,7 +159,7 @@ Public Class frmFind
 
     End Sub
 
-    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
         Me.Close()
     End Sub
 

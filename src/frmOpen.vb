@@ -26,7 +26,7 @@ Public Class frmOpen
         End Get
     End Property
 
-    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         _RetVal.Clear()
         Me.Close()
     End Sub
@@ -35,7 +35,7 @@ Public Class frmOpen
         btnOK_Click(Me, Nothing)
     End Sub
 
-    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         ' Every selected row is returned, not only the focused one; a focused row with an empty
         ' name returns nothing.
         If ListView1.FocusedItem IsNot Nothing AndAlso ListView1.FocusedItem.SubItems(0).Text <> "" Then
