@@ -524,7 +524,8 @@ Public Class CodeLibMySQLVS
     ''' </summary>
     Private Sub ShowSelectedItem()
         Dim tnSelected As TreeNode = tvCodeItems.SelectedNode
-        If tnSelected Is Nothing Then
+        ' Mono keeps a removed node as the selected one, so a node out of the tree counts as none.
+        If tnSelected Is Nothing OrElse tnSelected.TreeView Is Nothing Then
             ClearControls()
             PrevNodeTag = -1
             Exit Sub

@@ -24,6 +24,8 @@ Namespace ICSharpCode.TextEditor
 
         Public Overrides Property Text As String
             Get
+                ' The base constructor reads Text before the text area exists.
+                If ActiveTextAreaControl Is Nothing Then Return ""
                 Return ActiveTextAreaControl.TextArea.Text
             End Get
             Set(value As String)
