@@ -303,6 +303,7 @@ Public Class CodeLibMySQLVS
         ' value reflects only the dialog.
         frm = New frmLogin
         If frm.ShowDialog = DialogResult.Cancel Then
+            frm.Dispose()
             Try
                 ViewerWindow.Close(vsSaveChanges.vsSaveChangesNo)
                 SearchWindow.Close(vsSaveChanges.vsSaveChangesNo)
@@ -310,6 +311,7 @@ Public Class CodeLibMySQLVS
             End Try
             Return False
         Else
+            frm.Dispose()
             Me.Refresh()
             Return True
         End If

@@ -25,6 +25,7 @@ Public Class frmConnMgr
         If cf.ShowDialog = DialogResult.OK Then
             loadListview(cf.ProfileName)
         End If
+        cf.Dispose()
     End Sub
 
     Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdit.Click
@@ -33,6 +34,7 @@ Public Class frmConnMgr
         If CF.ShowDialog = DialogResult.OK Then
             loadListview(CF.ProfileName)
         End If
+        CF.Dispose()
 
     End Sub
 

@@ -217,6 +217,9 @@ Public Class frmFind
             End If
         End If
 
+        ' Mono's RichTextBox.Find returns the match without selecting it.
+        If Index <> -1 Then txtBox.Select(Index, SearchText.Length)
+
         If Index <> -1 AndAlso _
            Mode = "Replace" Then
             ' Find selects the match, so assigning SelectedText replaces exactly the matched
@@ -399,6 +402,7 @@ Public Class frmFind
             ' replaced text.
             If Index >= LastIndex Then
                 LastIndex = Index
+                txtBox.Select(Index, SearchText.Length)
                 txtBox.SelectedText = ReplaceText
             Else
                 LastIndex = -1

@@ -8,6 +8,7 @@ dotnet build tests/CodeLibMySQLVS.Tests/CodeLibMySQLVS.Tests.vbproj -nologo -v q
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 out=tests/CodeLibMySQLVS.Tests/bin/Debug/net48
 status=0
+rm -f "$out/results.xml"
 xvfb-run -a -s "-screen 0 1280x1024x24" env MONO_IOMAP=all \
   mono "$runner" "$out/CodeLibMySQLVS.Tests.dll" -noappdomain -parallel none -xml "$out/results.xml" || status=$?
 # The plain closing line: counts read from xunit's result file.

@@ -6,6 +6,7 @@ Public Class ConnectTests
     Public Sub LoadingAddsTheCommandAndItsButtonAndQueryStatusEnablesOnlyIt()
         Ui.Run(Sub()
                    Dim app As New Host.HostApplication()
+                   Session.Current = app
                    Assert.NotNull(app.FindButton(CommandName))
                    Dim status As EnvDTE.vsCommandStatus
                    Dim connect As EnvDTE.IDTCommandTarget = CType(app.AddIn, EnvDTE.IDTCommandTarget)

@@ -22,6 +22,7 @@ Public Class ProfileTests
         Db.NewTable("Alpha", True)
         Ui.Run(Sub()
                    Dim app As New Host.HostApplication()
+                   Session.Current = app
                    Ui.Answer(Of frmConnMgr)(Sub(m)
                                                 m.btnNew.PerformClick()
                                                 Dim item As XmlNode = Profiles()(0)
@@ -96,6 +97,7 @@ Public Class ProfileTests
         Db.NewTable("Alpha", True)
         Ui.Run(Sub()
                    Dim app As New Host.HostApplication()
+                   Session.Current = app
                    Ui.Answer(Of frmLogin)(Sub(f)
                                               f.txtUsername.Text = "Nobody"
                                               f.btnOK.PerformClick()

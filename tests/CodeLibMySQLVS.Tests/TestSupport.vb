@@ -28,6 +28,14 @@ Friend Module Ui
                                      body()
                                  Catch ex As Exception
                                      failure = ex
+                                 Finally
+                                     ' Dialogs that the add-in leaves undisposed are finalized while
+                                     ' their owner is alive: Mono's finalizer fails on a disposed owner.
+                                     GC.Collect()
+                                     GC.WaitForPendingFinalizers()
+                                     ' A failed test still closes its host, so the next starts clean.
+                                     If Session.Current IsNot Nothing AndAlso Not Session.Current.IsShutDown Then Session.Current.Shutdown()
+                                     Session.Current = Nothing
                                  End Try
                                  tm.Stop()
                              End Sub)
@@ -72,9 +80,9 @@ Friend Module Ui
         Answers.Add(New KeyValuePair(Of String, Action(Of Form))(GetType(T).Name, Sub(f) act(CType(f, T))))
     End Sub
 
-    ''' <summary>Answers the next message box with the button whose text is given.</summary>
-    Public Sub AnswerMessage(ByVal button As String)
-        Answers.Add(New KeyValuePair(Of String, Action(Of Form))("MessageBoxForm", Sub(f) ClickButton(f, button)))
+    ''' <summary>Answers the next message box, or another dialog by its type's name, with a button.</summary>
+    Public Sub AnswerMessage(ByVal button As String, Optional ByVal typeName As String = "MessageBoxForm")
+        Answers.Add(New KeyValuePair(Of String, Action(Of Form))(typeName, Sub(f) ClickButton(f, button)))
     End Sub
 
     ''' <summary>Clicks the button with that text, or the first button, or closes the form.</summary>
@@ -162,6 +170,8 @@ Friend Module Session
     Public Const CommandName As String = "CodeLibMySQLVS.Connect.CodeLibMySQLVS"
     Public Const User As String = "tester"
     Public Const Password As String = "secret"
+    ''' <summary>The host of the running test.</summary>
+    Public Current As Host.HostApplication
 
     ''' <summary>
     ''' Clears what other tests left: tables opened at start, saved state, profiles. The user
@@ -169,6 +179,7 @@ Friend Module Session
     ''' </summary>
     Public Sub Reset(Optional ByVal defaultProfile As Boolean = True)
         Db.Exec("UPDATE CodeTable SET bCheck = 0")
+        Db.Exec("DELETE FROM CodeLink")
         Db.AddUser(User, Password, Permit.ReadWrite)
         SaveSetting(AppName, "Settings", "SaveState", "False")
         Dim profiles As String = ""
@@ -191,6 +202,7 @@ Friend Module Session
     ''' <summary>Starts the host and runs the add-in's command, logging in as tester.</summary>
     Public Function Start() As Host.HostApplication
         Dim app As New Host.HostApplication()
+        Current = app
         AnswerLogin()
         app.Click(CommandName)
         Ui.Pump()
