@@ -18,13 +18,9 @@ Namespace VSUserControlHostLib
         ''' typeName, docks it to fill this control and returns it.
         ''' </summary>
         Public Function HostUserControl(ByVal assemblyPath As String, ByVal typeName As String) As Object Implements IVSUserControlHostCtl.HostUserControl
-            Dim asm As [Assembly] = [Assembly].LoadFrom(assemblyPath)
-            Dim ctl As Control = CType(asm.CreateInstance(typeName), Control)
-            If ctl Is Nothing Then
-                Throw New TypeLoadException("Type '" & typeName & "' was not found in " & assemblyPath & ".")
-            End If
+            Dim ctl As Control = CType([Assembly].LoadFrom(assemblyPath).CreateInstance(typeName), Control)
             ctl.Dock = DockStyle.Fill
-            Me.Controls.Add(ctl)
+            Controls.Add(ctl)
             Return ctl
         End Function
 
