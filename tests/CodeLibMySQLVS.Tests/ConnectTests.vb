@@ -98,7 +98,7 @@ Public Class ConnectTests
     End Sub
 
     <Fact>
-    Public Sub LinkToMainWindowLinksOnlyWindowsThatDoNotAutoHide()
+    Public Sub LinkToMainWindowLinksAToolWindowThatDoesNotAutoHide()
         Session.Reset()
         Ui.Run(Sub()
                    Dim app As Host.HostApplication = Session.Start()
