@@ -50,7 +50,7 @@ Public Class ChildPage
 
     End Sub
 
-    Private Sub lvRoot_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvRoot.MouseDown
+    Private Sub lvRoot_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvRoot.Click
         If CType(sender, ListView).SelectedItems.Count = 0 Then Exit Sub
         ' Each item's Tag must be a key held in CurNodeKeys, with a TreeNode as its value.
         Me._frmMain.tvCodeItems.SelectedNode = CType(Me._CurNodeKeys(CType(CType(sender, ListView).SelectedItems(0).Tag, String)), TreeNode)

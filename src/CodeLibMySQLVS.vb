@@ -518,6 +518,8 @@ Public Class CodeLibMySQLVS
         ' Another open page becomes current; with none left the tree is reset.
         tbRootSelectedIndex = -1
         tcTabPages_SelectedIndexChanged(Me, Nothing)
+        ' Mono selects no other node when the selected one is removed, so the viewer is updated here.
+        ShowSelectedItem()
     End Sub
 
     ''' <summary>

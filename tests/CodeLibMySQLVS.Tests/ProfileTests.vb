@@ -182,11 +182,17 @@ Public Class ProfileTests
         Db.NewTable("Alpha", True)
         Db.NewTable("Beta", True)
         Db.NewTable("Gamma", True)
+        Dim item As Integer = Db.AddItem("Beta", 0, "Shown", notes:="Beta notes")
         Ui.Run(Sub()
                    Dim app As Host.HostApplication = Session.Start()
                    Dim ctl As Global.CodeLibMySQLVS.CodeLibMySQLVS = Session.Contents
+                   ' The table of the item shown is the current one, and closing it clears the viewer.
+                   ctl.tvCodeItems.SelectedNode = Session.Node("Beta", item)
+                   Ui.Pump()
+                   Assert.Equal("Beta notes", ctl._CodeLibViewer.rtbNotes.Text)
                    Dim closed As String = curTabPage.Text
                    ctl.miClose.PerformClick()
+                   Assert.Equal("", ctl._CodeLibViewer.rtbNotes.Text)
                    Assert.Equal(0, CInt(Db.Exec("SELECT bCheck FROM CodeTable WHERE TableName = ?", closed)))
                    Assert.Equal(2, ctl.tvCodeItems.Nodes(0).Nodes.Count)
                    Assert.False(collTabPages.Contains(closed))

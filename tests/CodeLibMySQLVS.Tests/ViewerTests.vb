@@ -150,9 +150,14 @@ Public Class ViewerTests
                    Ui.Raise(Viewer.lvChildParent, "OnDoubleClick", EventArgs.Empty)
                    Assert.Same(Session.Node("Alpha", child), Session.Contents.tvCodeItems.SelectedNode)
 
+                   ' A click on a row of the table's page, in the order Mono raises it: MouseDown
+                   ' comes before the row is selected, Click after.
                    Dim page As ChildPage = CType(collTabPages("Alpha"), ChildPage)
+                   Dim press As New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)
+                   Ui.Raise(page.lvRoot, "OnMouseDown", press)
                    page.lvRoot.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Parent").Selected = True
-                   Ui.Raise(page.lvRoot, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                   Ui.Raise(page.lvRoot, "OnMouseUp", press)
+                   Ui.Raise(page.lvRoot, "OnClick", press)
                    Assert.Same(Session.Node("Alpha", parent), Session.Contents.tvCodeItems.SelectedNode)
                    app.Shutdown()
                End Sub)
