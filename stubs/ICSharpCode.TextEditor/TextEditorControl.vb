@@ -127,7 +127,8 @@ Namespace ICSharpCode.TextEditor
         End Sub
     End Class
 
-    ' X is the column and Y the line, both from 0.
+    ' X is the column and Y the line, both from 0. The caret stands at the end of the selection, as
+    ' the editor's does after a selection is made from left to right.
     Public Class Caret
         Private ReadOnly area As TextArea
 
@@ -137,7 +138,7 @@ Namespace ICSharpCode.TextEditor
 
         Public ReadOnly Property Offset As Integer
             Get
-                Return area.SelectionStart
+                Return area.SelectionStart + area.SelectionLength
             End Get
         End Property
 

@@ -308,9 +308,17 @@ Public Class ViewerTests
                    Dim find As New frmFind(editor) With {.Mode = "Code"}
                    find.Show()
                    find.txtFind.Text = "total"
-                   find.chkMatchWord.Checked = True
-                   find.btnFind.PerformClick()
+                   ' Each Find Next goes on from the last match and wraps to the first.
+                   For Each start As Integer In New Integer() {4, 12, 23, 4}
+                       find.btnFind.PerformClick()
+                       Assert.Equal(start, editor.ActiveTextAreaControl.TextArea.SelectionStart)
+                   Next
                    Assert.Equal("Total", editor.ActiveTextAreaControl.SelectionManager.SelectedText)
+                   find.chkMatchWord.Checked = True
+                   For Each start As Integer In New Integer() {12, 4}
+                       find.btnFind.PerformClick()
+                       Assert.Equal(start, editor.ActiveTextAreaControl.TextArea.SelectionStart)
+                   Next
                    find.chkMatchCase.Checked = True
                    find.txtReplace.Text = "sum"
                    find.btnReplace.PerformClick()
