@@ -224,6 +224,14 @@ Public Class ViewerTests
         Db.NewTable("Alpha", True)
         Dim item As Integer = Db.AddItem("Alpha", 0, "With a file")
         Db.Exec("INSERT INTO FilesAlpha (ItemID, FileName, FileSize, File) VALUES (?, 'view.txt', 4, 'view')", item)
+        ' A notepad.exe first on PATH that writes down the file it is given and ends.
+        Dim bin As String = IO.Path.Combine(IO.Path.GetTempPath, "codelib-notepad")
+        Dim handedOn As String = IO.Path.Combine(bin, "file")
+        If IO.Directory.Exists(bin) Then IO.Directory.Delete(bin, True)
+        IO.Directory.CreateDirectory(bin)
+        IO.File.WriteAllText(IO.Path.Combine(bin, "notepad.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" > """ & handedOn & ".part"" && mv """ & handedOn & ".part"" """ & handedOn & """" & vbLf)
+        Process.Start("chmod", "+x " & IO.Path.Combine(bin, "notepad.exe")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", bin & ":" & Environment.GetEnvironmentVariable("PATH"))
         Ui.Run(Sub()
                    Dim app As Host.HostApplication = Session.Start()
                    SelectNode(Session.Node("Alpha", item))
@@ -232,12 +240,15 @@ Public Class ViewerTests
                    Ui.Pump()
                    Viewer.lvFile.Items(0).Selected = True
                    Viewer.lvFile.FocusedItem = Viewer.lvFile.Items(0)
-                   Try
-                       Viewer.miView.PerformClick()
-                   Catch ex As ComponentModel.Win32Exception
-                       ' No program here is associated with text files, so opening the file fails.
-                   End Try
-                   Assert.Equal("view", IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetTempPath, "ZipTemp", "view.txt")))
+                   Viewer.miView.PerformClick()
+                   Dim extracted As String = IO.Path.Combine(IO.Path.GetTempPath, "ZipTemp", "view.txt")
+                   Assert.Equal("view", IO.File.ReadAllText(extracted))
+                   ' No program here opens a text file, so View hands it to notepad.exe.
+                   For n As Integer = 1 To 100
+                       If IO.File.Exists(handedOn) Then Exit For
+                       Threading.Thread.Sleep(50)
+                   Next
+                   Assert.Equal(extracted, IO.File.ReadAllText(handedOn).Trim)
                    app.Shutdown()
                End Sub)
     End Sub
