@@ -334,7 +334,10 @@ Public Class CodeLibMySQLVS
             Try
                 OdbcReader = OdbcComm.ExecuteReader(CommandBehavior.Default)
             Catch ex As Exception
+                ' There is no reader to read the tables from, so none are opened.
                 MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                OdbcComm.Dispose()
+                Exit Sub
             End Try
             arrTables = New ArrayList
             While OdbcReader.Read

@@ -14,9 +14,9 @@
 
         'Add any initialization after the InitializeComponent() call
         lvSearchItemSorter = New ListViewItemComparer
-        ' Three modes, one for each of the three columns added in InitializeComponent, so Date
-        ' Added is compared in String mode like the others.
-        lvSearchItemSorter.ColumnModes = New ListViewItemComparer.ComparerMode() {ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.String}
+        ' Three modes, one for each of the three columns added in InitializeComponent; Date
+        ' Added is compared as dates.
+        lvSearchItemSorter.ColumnModes = New ListViewItemComparer.ComparerMode() {ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.DateTime}
         Me.lvSearch.ListViewItemSorter = lvSearchItemSorter
     End Sub
 

@@ -105,6 +105,8 @@ Public Class CodeLibViewer
 
         Dim i As Integer
         For i = 0 To alFilenames.Count - 1
+            ' A file whose record no longer exists was not extracted, so there is nothing to open.
+            If alFilenames.Item(i) Is Nothing Then Continue For
             Try
                 System.Diagnostics.Process.Start(alFilenames.Item(i).ToString)
             Catch ex As Exception
@@ -225,8 +227,9 @@ Public Class CodeLibViewer
             End If
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
-            ' On any failure the error is shown and an empty string is returned instead of the
-            ' path.
+            ' On any failure the error is shown, the half-written file is let go and an empty
+            ' string is returned instead of the path.
+            If Not fs Is Nothing Then fs.Close()
             ExtractFile = ""
         End Try
         If Not gVariables.OdbcReader Is Nothing Then

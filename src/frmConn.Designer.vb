@@ -68,7 +68,7 @@ Partial Class frmConn
         'btnOK
         '
         Me.btnOK.BackColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(236, Byte), CType(233, Byte), CType(216, Byte))
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.None
         Me.btnOK.Enabled = False
         Me.btnOK.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btnOK.Location = New System.Drawing.Point(196, 192)

@@ -132,7 +132,7 @@ Nextn:
         ListView1.EndUpdate()
     End Sub
 
-    Private Function QuoteXPath(ByVal value As String) As String
+    Friend Shared Function QuoteXPath(ByVal value As String) As String
         If Not value.Contains("'") Then Return "'" & value & "'"
         If Not value.Contains("""") Then Return """" & value & """"
         Return "concat('" & value.Replace("'", "', ""'"", '") & "')"

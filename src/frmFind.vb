@@ -247,9 +247,16 @@ Public Class frmFind
         Dim iEnd As Integer
         Dim iWrapStart As Integer
         Dim iWrapEnd As Integer
+        Dim bWrapped As Boolean
         Dim ex As Exception
 
         If SearchText Is Nothing Then Exit Sub
+
+        ' Replace starts at the selection itself so the match a previous Find selected is found
+        ' again and replaced, not skipped.
+        If Mode = "Replace" AndAlso txtBox.ActiveTextAreaControl.SelectionManager.SelectionCollection.Count > 0 Then
+            txtBox.ActiveTextAreaControl.Caret.Position = txtBox.Document.OffsetToPosition(txtBox.ActiveTextAreaControl.SelectionManager.SelectionCollection(0).Offset)
+        End If
 
         ' Each pass searches from the caret. A candidate rejected by the whole-word test
         ' leaves the caret at its end, so the next pass starts past it.
@@ -263,6 +270,14 @@ Public Class frmFind
             End If
 
             If Index = -1 Then
+                ' A whole word is looked for once more from the top by the passes above, so a
+                ' first match inside a longer word does not hide a later whole word.
+                If WholeWord AndAlso Not bWrapped Then
+                    bWrapped = True
+                    txtBox.ActiveTextAreaControl.Caret.Position = txtBox.Document.OffsetToPosition(0)
+                    Continue Do
+                End If
+
                 'Nothing after the caret, so start again at the top
                 If MatchCase Then
                     Index = txtBox.Document.TextContent.IndexOf(SearchText, 0)
@@ -417,9 +432,11 @@ Public Class frmFind
                              ByVal MatchCase As Boolean, _
                              ByVal WholeWord As Boolean)
 
-        ' String.Replace matches case exactly and ignores word boundaries. Assigning Text
-        ' replaces the whole document in one step.
-        txtBox.Text = txtBox.Text.Replace(SearchText, ReplaceText)
+        ' Match Case and Match Whole Word hold as in Find, where only ASCII letters and digits are
+        ' word characters. Assigning Text replaces the whole document in one step.
+        Dim pattern As String = Regex.Escape(SearchText)
+        If WholeWord Then pattern = "(?<![A-Za-z0-9])" & pattern & "(?![A-Za-z0-9])"
+        txtBox.Text = Regex.Replace(txtBox.Text, pattern, Function(m As Match) ReplaceText, If(MatchCase, RegexOptions.None, RegexOptions.IgnoreCase))
     End Sub
 
     ''' <summary>

@@ -75,14 +75,15 @@ Public Class frmPassword
    End Sub
 
    ''' <summary>
-   ''' Only Enter in tbNew confirms, so in SetupPass the match check can run before tbConfirm is
-   ''' filled. OK_Clicked never reads the Nothing EventArgs.
+   ''' Enter confirms in tbConfirm, and in tbNew only when it is the one box (CheckPass), so in
+   ''' SetupPass the match check waits for the confirmation. OK_Clicked never reads the Nothing
+   ''' EventArgs.
    ''' </summary>
    Private Sub tbConfirm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) _
-   Handles tbNew.KeyDown
+   Handles tbNew.KeyDown, tbConfirm.KeyDown
       Select Case e.KeyCode
          Case Keys.Enter
-            OK_Clicked(Me, Nothing)
+            If sender Is tbConfirm OrElse _Mode = Mode.CheckPass Then OK_Clicked(Me, Nothing)
       End Select
    End Sub
 End Class

@@ -128,11 +128,11 @@ Module gVariables
     Dim Key() As Byte = _
       Encoding.ASCII.GetBytes(pk.ToCharArray)
 
-    'Escape the text and convert it to a byte array of ASCII characters
+    'Escape the text and convert it to a byte array of UTF-8 characters
     str = EncodeToSQL(str)
 
     Dim Word() As Byte = _
-      Encoding.ASCII.GetBytes(str.ToCharArray)
+      Encoding.UTF8.GetBytes(str.ToCharArray)
 
     '--Use the ASCII characters to initialize the
     'Rijndael IV array:
@@ -231,10 +231,11 @@ Module gVariables
       objCryptStream.Close()
     End Try
 
-    'Convert to decrypted bytes to string (in ASCII):
-    DecryptedText = Encoding.ASCII.GetString(output)
+    'Convert to decrypted bytes to string (in UTF-8):
+    DecryptedText = Encoding.UTF8.GetString(output)
 
-    Return DecrToSQL(DecryptedText)
+    'Undo the escaping that EncryptString did
+    Return DecrToSQL(DecryptedText).Replace("''", "'").Replace("\\", "\")
   End Function
 
   ' strip null characters

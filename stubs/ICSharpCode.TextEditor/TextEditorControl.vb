@@ -114,6 +114,16 @@ Namespace ICSharpCode.TextEditor
             End Get
         End Property
 
+        ' The one selection there is, or none.
+        Public ReadOnly Property SelectionCollection As List(Of DefaultSelection)
+            Get
+                Dim d As DefaultDocument = area.Document
+                Dim list As New List(Of DefaultSelection)
+                If area.SelectionLength > 0 Then list.Add(New DefaultSelection(d, d.OffsetToPosition(area.SelectionStart), d.OffsetToPosition(area.SelectionStart + area.SelectionLength)))
+                Return list
+            End Get
+        End Property
+
         Public Sub ClearSelection()
             area.SelectionLength = 0
         End Sub

@@ -26,7 +26,7 @@ Public Class ProfileTests
                    Ui.Answer(Of frmConnMgr)(Sub(m)
                                                 m.btnNew.PerformClick()
                                                 Dim item As XmlNode = Profiles()(0)
-                                                Assert.Equal("Local", item.Attributes("name").Value)
+                                                Assert.Equal("Joe's", item.Attributes("name").Value)
                                                 Assert.Equal(EncryptString("codelib", AppKey), item("Password").InnerText)
                                                 m.btnNew.PerformClick()
                                                 Assert.Equal(1, Profiles().Count)
@@ -42,16 +42,18 @@ Public Class ProfileTests
                                                 Assert.Equal("DRIVER={MySQL ODBC 3.51 Driver};DATABASE=CodeLib;SERVER=localhost;UID=codelib;PASSWORD=codelib;OPTION=2091;", m.connString)
                                             End Sub)
                    Ui.Answer(Of frmConn)(Sub(f)
-                                             FillProfile(f, "Local")
+                                             FillProfile(f, "Joe's")
                                              f.btnTest.PerformClick()
                                              f.btnOK.PerformClick()
                                          End Sub)
                    Ui.AnswerMessage("OK")
                    Ui.Answer(Of frmConn)(Sub(f)
-                                             FillProfile(f, "Local")
+                                             FillProfile(f, "Joe's")
                                              f.btnOK.PerformClick()
                                          End Sub)
                    Ui.AnswerMessage("OK")
+                   ' A name that is taken keeps the dialog open.
+                   Ui.Answer(Of frmConn)(Sub(f) f.btnCancel.PerformClick())
                    Session.AnswerLogin()
                    app.Click(CommandName)
                    Assert.Equal({"TESTS COMPLETED SUCCESSFULLY!", "This Profile Name already exists."}, Ui.Messages)
@@ -69,6 +71,7 @@ Public Class ProfileTests
                                                 m.ListView1.Items(0).Selected = True
                                                 m.btnEdit.PerformClick()
                                                 Assert.Equal("otherhost", Profiles()(0)("ServerName").InnerText)
+                                                m.btnEdit.PerformClick()
                                                 m.ListView1.Items(0).Selected = True
                                                 m.btnDelete.PerformClick()
                                                 Assert.Equal(1, Profiles().Count)
@@ -81,7 +84,12 @@ Public Class ProfileTests
                                              Assert.False(f.txtProfile.Enabled)
                                              Assert.Equal("codelib", f.txtPassword.Text)
                                              f.txtServer.Text = "otherhost"
+                                             f.txtPassword.Text = "co'de\lib"
                                              f.btnOK.PerformClick()
+                                         End Sub)
+                   Ui.Answer(Of frmConn)(Sub(f)
+                                             Assert.Equal("co'de\lib", f.txtPassword.Text)
+                                             f.btnCancel.PerformClick()
                                          End Sub)
                    Ui.AnswerMessage("No")
                    Ui.AnswerMessage("Yes")
@@ -145,6 +153,23 @@ Public Class ProfileTests
                    Assert.True(IsDate(row.SubItems(2).Text))
                    app.Shutdown()
                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AFailedTableQueryIsShownOnceAndTheTreeStaysEmpty()
+        Session.Reset()
+        Db.NewTable("Alpha", True)
+        Db.Exec("RENAME TABLE CodeLink TO CodeLinkAway")
+        Try
+            Ui.Run(Sub()
+                       Dim app As Host.HostApplication = Session.Start()
+                       Assert.Contains("CodeLink", Ui.Messages.Single)
+                       Assert.Equal(0, Session.Contents.tvCodeItems.Nodes(0).Nodes.Count)
+                       app.Shutdown()
+                   End Sub)
+        Finally
+            Db.Exec("RENAME TABLE CodeLinkAway TO CodeLink")
+        End Try
     End Sub
 
     <Fact>

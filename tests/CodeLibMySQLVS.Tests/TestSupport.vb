@@ -184,7 +184,7 @@ Friend Module Session
         SaveSetting(AppName, "Settings", "SaveState", "False")
         Dim profiles As String = ""
         If defaultProfile Then
-            profiles = "<item name=""Local"" selected=""1""><UserName>codelib</UserName><Password>" & _
+            profiles = "<item name=""Joe's"" selected=""1""><UserName>codelib</UserName><Password>" & _
                        EncryptString("codelib", AppKey) & "</Password><ServerName>localhost</ServerName></item>"
         End If
         IO.File.WriteAllText(xmlPath, "<?xml version=""1.0"" encoding=""utf-8""?><CodeLib><ConnectionProfileList>" & profiles & "</ConnectionProfileList></CodeLib>")

@@ -100,6 +100,9 @@ Public Class ViewerTests
         Db.AddItem("Alpha", 0, "Rate 50abx")
         Dim inCode As Integer = Db.AddItem("Beta", 0, "Plain", code:="' 50%_x in the code")
         Db.AddItem("Beta", 0, "Notes only", notes:="50%_x")
+        ' Dates across a new year, so that their text and their time sort apart.
+        Db.Exec("UPDATE ItemsAlpha SET DateAdded = '2025-11-30'")
+        Db.Exec("UPDATE ItemsBeta SET DateAdded = IF(Description = 'Plain', '2026-02-01', '2026-10-05')")
         Ui.Run(Sub()
                    Dim app As Host.HostApplication = Session.Start()
                    Dim ctl As Global.CodeLibMySQLVS.CodeLibMySQLVS = Session.Contents
@@ -119,6 +122,8 @@ Public Class ViewerTests
                    Dim hit As ListViewItem = results.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Plain")
                    Assert.Equal("Beta", hit.SubItems(1).Text)
                    Assert.True(IsDate(hit.SubItems(2).Text))
+                   Ui.Raise(results, "OnColumnClick", New ColumnClickEventArgs(2))
+                   Assert.Equal({"Rate 50%_x", "Plain", "Notes only"}, results.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
 
                    results.Focus()
                    Ui.Pump()
@@ -249,6 +254,11 @@ Public Class ViewerTests
                        Threading.Thread.Sleep(50)
                    Next
                    Assert.Equal(extracted, IO.File.ReadAllText(handedOn).Trim)
+                   ' A file whose record is gone is not extracted, and nothing is opened.
+                   IO.File.Delete(handedOn)
+                   Db.Exec("DELETE FROM FilesAlpha")
+                   Viewer.miView.PerformClick()
+                   Assert.False(IO.File.Exists(handedOn))
                    app.Shutdown()
                End Sub)
     End Sub
@@ -330,17 +340,26 @@ Public Class ViewerTests
                        find.btnFind.PerformClick()
                        Assert.Equal(start, editor.ActiveTextAreaControl.TextArea.SelectionStart)
                    Next
-                   find.chkMatchCase.Checked = True
+                   ' Replace replaces the match that Find selected.
                    find.txtReplace.Text = "sum"
                    find.btnReplace.PerformClick()
-                   Assert.Equal("Dim Total = sum + Subtotal", editor.Text)
+                   Assert.Equal("Dim sum = total + Subtotal", editor.Text)
+                   find.chkMatchCase.Checked = True
+                   find.txtFind.Text = "Sub"
                    find.btnFind.PerformClick()
                    Assert.Equal("The specified text was not found.", Ui.Messages.Single)
+                   ' After the wrap, a first match inside a word gives way to a later whole word.
                    find.chkMatchCase.Checked = False
-                   find.txtFind.Text = "Sub"
-                   find.txtReplace.Text = ""
+                   editor.Text = "Subtotal = total"
+                   find.txtFind.Text = "total"
+                   For n As Integer = 1 To 2
+                       find.btnFind.PerformClick()
+                       Assert.Equal(11, editor.ActiveTextAreaControl.TextArea.SelectionStart)
+                   Next
+                   ' Replace All keeps to Match Case and Match Whole Word too.
+                   find.txtFind.Text = "TOTAL"
                    find.btnReplaceAll.PerformClick()
-                   Assert.Equal("Dim Total = sum + total", editor.Text)
+                   Assert.Equal("Subtotal = sum", editor.Text)
                    find.Close()
                End Sub)
     End Sub
