@@ -50,7 +50,7 @@ Public Class ChildPage
 
     End Sub
 
-    Private Sub lvRoot_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvRoot.Click
+    Private Sub lvRoot_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvRoot.Click
         If CType(sender, ListView).SelectedItems.Count = 0 Then Exit Sub
         ' Each item's Tag must be a key held in CurNodeKeys, with a TreeNode as its value.
         Me._frmMain.tvCodeItems.SelectedNode = CType(Me._CurNodeKeys(CType(CType(sender, ListView).SelectedItems(0).Tag, String)), TreeNode)
@@ -60,8 +60,8 @@ Public Class ChildPage
 
     Private Sub lvRoot_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvRoot.KeyDown
         If e.KeyCode = Keys.Enter And lvRoot.Focused Then
-            ' Nothing is passed as the event args because lvRoot_MouseDown never reads them.
-            lvRoot_MouseDown(sender, Nothing)
+            ' Nothing is passed as the event args because lvRoot_Click never reads them.
+            lvRoot_Click(sender, Nothing)
         End If
     End Sub
 
@@ -81,6 +81,6 @@ Public Class ChildPage
         ' items.
         Me.lvRoot.Sort()
         Me.Cursor = Cursors.Default
-    End Sub 'lv_ColumnClick
+    End Sub
 
 End Class

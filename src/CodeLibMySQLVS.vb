@@ -107,17 +107,17 @@ Public Class CodeLibMySQLVS
         LoadTables()
     End Sub
 
-    Public Shared Function ToBitmap(ByVal pTIFImage As String) As Bitmap
+    Public Shared Function ToBitmap(ByVal ResourceName As String) As Bitmap
 
         'Pass the file containing the embedded bitmap.
 
-        Return DirectCast(rmToolBarItems.GetObject(pTIFImage), System.Drawing.Bitmap)
+        Return DirectCast(rmToolBarItems.GetObject(ResourceName), System.Drawing.Bitmap)
 
     End Function
 
     Private Sub InitToolBar()
-        AddHandler _CodeLibViewer.tbRoot.SelectedIndexChanged, AddressOf tcTabPages_SelectedIndexChanged
-        AddHandler _CodeLibViewer.tbRoot.DoubleClick, AddressOf tcTabPages_DoubleClick
+        AddHandler _CodeLibViewer.tbRoot.SelectedIndexChanged, AddressOf tbRoot_SelectedIndexChanged
+        AddHandler _CodeLibViewer.tbRoot.DoubleClick, AddressOf tbRoot_DoubleClick
         'connect tbb
         tbbConnect.ImageIndex = imageList2.Images.AddStrip(ToBitmap("DBconnect"))
         tbbOpen.ImageIndex = imageList2.Images.AddStrip(ToBitmap("OpenFile"))
@@ -238,14 +238,12 @@ Public Class CodeLibMySQLVS
         _CodeLibViewer.lvChildParent.Invalidate()
     End Sub
 
-    Private Function CheckOdbcReader() As Boolean
+    Private Function ConnectAndLogin() As Boolean
         Dim frm As frmLogin
         Try
             OdbcConn = New OdbcConnection(strProvider)
             OdbcConn.Open()
-            ' bError marks that a server-wide value was changed. It does not mean a failure
-            ' happened.
-            Dim bError As Boolean = False
+            Dim bChanged As Boolean = False
             ' check MySQL max_allowed_packet
             OdbcComm = New OdbcCommand("SELECT @@max_allowed_packet", OdbcConn)
             ' 1048576 is 1 MiB. At or below it, the limit is raised to 33553408, which is 32 MiB
@@ -256,7 +254,7 @@ Public Class CodeLibMySQLVS
                 OdbcComm = New OdbcCommand("SET GLOBAL max_allowed_packet=33553408", OdbcConn)
                 OdbcComm.ExecuteNonQuery()
                 OdbcComm.Dispose()
-                bError = True
+                bChanged = True
             End If
             OdbcComm.Dispose()
 
@@ -268,7 +266,7 @@ Public Class CodeLibMySQLVS
                 OdbcComm = New OdbcCommand("SET GLOBAL key_buffer_size=16777216", OdbcConn)
                 OdbcComm.ExecuteNonQuery()
                 OdbcComm.Dispose()
-                bError = True
+                bChanged = True
             End If
             OdbcComm.Dispose()
 
@@ -282,12 +280,12 @@ Public Class CodeLibMySQLVS
                 With OdbcComm
                     .Dispose()
                 End With
-                bError = True
+                bChanged = True
             End If
             OdbcComm.Dispose()
 
             'recreate connection to reset buffer settings
-            If bError Then
+            If bChanged Then
                 ' A global value only reaches sessions opened after it is set, so the connection
                 ' is reopened to pick up the new buffers.
                 With OdbcConn
@@ -320,7 +318,7 @@ Public Class CodeLibMySQLVS
     Private Sub LoadTables()
         Dim prevTabPage As ChildPage
         Dim prevMDB As String
-        If CheckOdbcReader() Then
+        If ConnectAndLogin() Then
             Dim arrTables As ArrayList
             Dim sTable As String
             Dim sItem As String
@@ -391,11 +389,11 @@ Public Class CodeLibMySQLVS
             End If
             ' -1 never equals a real tab index, so the call below always reloads curTabPage.
             tbRootSelectedIndex = -1
-            tcTabPages_SelectedIndexChanged(Me, Nothing)
+            tbRoot_SelectedIndexChanged(Me, Nothing)
         End If
     End Sub
 
-    Private Sub tcTabPages_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tbRoot_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
         ' A VB For evaluates its upper bound once, so this runs once per page open at the start,
         ' even as pages close.
         For w As Integer = 0 To (collTabPages.Count - 1)
@@ -403,7 +401,7 @@ Public Class CodeLibMySQLVS
         Next
     End Sub
 
-    Private Sub tcTabPages_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tbRoot_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' -1 means no tab pages are left, so the tree goes back to just the root.
         If _CodeLibViewer.tbRoot.SelectedIndex = -1 Then
             InitTreeView()
@@ -433,7 +431,7 @@ Public Class CodeLibMySQLVS
         Dim cTabPage As New ChildPage(Me)
         cTabPage.Text = sTable
         ' curTabPage is set before the page is added, since adding it can raise
-        ' tcTabPages_SelectedIndexChanged, which reads it.
+        ' tbRoot_SelectedIndexChanged, which reads it.
         curTabPage = cTabPage
         strMDB = sTable
         collTabPages.Add(cTabPage, sTable)
@@ -520,7 +518,7 @@ Public Class CodeLibMySQLVS
         End If
         ' Another open page becomes current; with none left the tree is reset.
         tbRootSelectedIndex = -1
-        tcTabPages_SelectedIndexChanged(Me, Nothing)
+        tbRoot_SelectedIndexChanged(Me, Nothing)
         ' Mono selects no other node when the selected one is removed, so the viewer is updated here.
         ShowSelectedItem()
     End Sub
@@ -586,7 +584,7 @@ Public Class CodeLibMySQLVS
                 MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
             For Each tnChild As TreeNode In tnSelected.Nodes
-                AddFileToLV(tnChild.Text, CInt(tnChild.Tag))
+                AddChildToLV(tnChild.Text, CInt(tnChild.Tag))
             Next
         End If
         ShowPanel("tbContent")
@@ -701,7 +699,7 @@ Public Class CodeLibMySQLVS
         End If
     End Sub
 
-    Private Sub OdbcReaderKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tvCodeItems.KeyDown
+    Private Sub tvCodeItems_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tvCodeItems.KeyDown
         Select Case e.KeyCode
             Case Keys.Up, Keys.Down, Keys.PageUp, Keys.PageDown, Keys.Home, Keys.End
                 ' While a search is running, navigation keys are swallowed so the list is not
@@ -727,7 +725,7 @@ Public Class CodeLibMySQLVS
         End With
     End Sub
 
-    Private Sub AddToTView(ByVal cLV As ListView, ByVal sObjName As String, ByVal sObjType As String, ByVal sObjDesc As String, ByVal sObjID As Integer, ByVal bIsChild As Boolean)
+    Private Sub AddToLV(ByVal cLV As ListView, ByVal sObjName As String, ByVal sObjType As String, ByVal sObjDesc As String, ByVal sObjID As Integer, ByVal bIsChild As Boolean)
         cLV.BeginUpdate()
         With cLV.Items.Add(sObjName)
             .Tag = sObjID
@@ -743,8 +741,8 @@ Public Class CodeLibMySQLVS
         cLV.EndUpdate()
     End Sub
 
-    Private Sub AddFileToLV(ByVal sFileName As String, ByVal iObjID As Integer)
-        With _CodeLibViewer.lvChildParent.Items.Add(sFileName)
+    Private Sub AddChildToLV(ByVal sNodeName As String, ByVal iObjID As Integer)
+        With _CodeLibViewer.lvChildParent.Items.Add(sNodeName)
             .Tag = iObjID
         End With
     End Sub
@@ -804,7 +802,7 @@ Public Class CodeLibMySQLVS
         curTabPage.lvRoot.EndUpdate()
     End Sub
 
-    Private Sub g_TreeViewItemDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibSearch.lvDoubleClick
+    Private Sub _CodeLibSearch_lvDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibSearch.lvDoubleClick
         If CType(sender, ListView).Focused Then
             With CType(sender, ListView).FocusedItem
                 If Not .SubItems(1).Text = strMDB Then
@@ -844,7 +842,7 @@ Public Class CodeLibMySQLVS
         ' A closed connection goes back through connect and login. Cancelling login aborts the
         ' open.
         If OdbcConn.State = ConnectionState.Closed Then
-            If Not CheckOdbcReader() Then Exit Sub
+            If Not ConnectAndLogin() Then Exit Sub
         End If
         Dim frm As New frmOpen
         Dim bOpened As Boolean
@@ -961,7 +959,7 @@ Public Class CodeLibMySQLVS
                     While OdbcReader.Read
                         ' In search results the third column shows DateAdded, and the second shows
                         ' the table name that double-click relies on.
-                        AddToTView(Me._CodeLibSearch.lvSearch, OdbcReader("Description").ToString, sTable, OdbcReader("DateAdded").ToString, CInt(OdbcReader("ID")), CBool(OdbcReader("bChild")))
+                        AddToLV(Me._CodeLibSearch.lvSearch, OdbcReader("Description").ToString, sTable, OdbcReader("DateAdded").ToString, CInt(OdbcReader("ID")), CBool(OdbcReader("bChild")))
                         iResult += 1
                     End While
                 Catch ex As Exception

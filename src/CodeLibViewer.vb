@@ -115,10 +115,10 @@ Public Class CodeLibViewer
         Next
     End Sub
 
-    Private Function ExportFile(ByVal Path As String, ByRef lv As ListView, Optional ByVal filename As String = "") As System.Collections.ArrayList
+    Private Function ExportFile(ByVal Path As String, ByRef lv As ListView, Optional ByVal TableName As String = "") As System.Collections.ArrayList
         Dim fullpath As String
         Dim alFilenames As New System.Collections.ArrayList
-        If filename = "" Then filename = "Files" & gVariables.strMDB
+        If TableName = "" Then TableName = "Files" & gVariables.strMDB
         Dim lastIndex As Integer
         Dim localFile As FileInfo
         Dim result As DialogResult
@@ -176,7 +176,7 @@ Public Class CodeLibViewer
                     End If
                     ' Only files pulled from the database are added to the returned list; linked
                     ' files copied from disk are not, so miView opens only extracted files.
-                    alFilenames.Add(ExtractFile(Path & System.IO.Path.DirectorySeparatorChar & lv.SelectedItems(i).Text, CInt(lv.SelectedItems(i).Tag), filename))
+                    alFilenames.Add(ExtractFile(Path & System.IO.Path.DirectorySeparatorChar & lv.SelectedItems(i).Text, CInt(lv.SelectedItems(i).Tag), TableName))
                 End If
                 System.Windows.Forms.Cursor.Current = Cursors.Default
             End If
@@ -185,11 +185,10 @@ Public Class CodeLibViewer
         Return alFilenames
     End Function
 
-    Private Function ExtractFile(ByVal Source As String, ByVal recID As Integer, ByVal TempConnStr As String) As String
+    Private Function ExtractFile(ByVal Source As String, ByVal recID As Integer, ByVal TableName As String) As String
         Dim sql_query(4) As String
         sql_query(0) = "SELECT `File` FROM `"
-        ' TempConnStr is used as the table name, not a connection string.
-        sql_query(1) = TempConnStr
+        sql_query(1) = TableName
         sql_query(2) = "` WHERE ID="
         sql_query(3) = recID
         sql_query(4) = ""
@@ -334,12 +333,12 @@ Public Class CodeLibViewer
     End Function
 
     Private Sub miInsert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miInsert.Click
-        Dim selCount As Integer = tacCode.Text.Trim.Length
+        Dim codeLength As Integer = tacCode.Text.Trim.Length
 
         Dim tDoc As TextDocument
         ' This condition must stay in step with cmCode_Popup, which enables the menu item on the
         ' same test.
-        If ((selCount > 0) AndAlso Not gVariables.applicationObject.ActiveDocument Is Nothing) Then
+        If ((codeLength > 0) AndAlso Not gVariables.applicationObject.ActiveDocument Is Nothing) Then
             tDoc = getTextDoc(gVariables.applicationObject.ActiveDocument.ProjectItem, False)
         Else
             Exit Sub
@@ -362,10 +361,10 @@ Public Class CodeLibViewer
 
     Private Sub cmCode_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmCode.Popup
         With cmCode.MenuItems
-            Dim selCount As Integer = tacCode.Text.Trim.Length
+            Dim codeLength As Integer = tacCode.Text.Trim.Length
             ' Item(0) is miInsert in the designer's order; reordering the menu would enable the
             ' wrong entry.
-            CType(.Item(0), MenuItem).Enabled = ((selCount > 0) AndAlso Not gVariables.applicationObject.ActiveDocument Is Nothing)
+            CType(.Item(0), MenuItem).Enabled = ((codeLength > 0) AndAlso Not gVariables.applicationObject.ActiveDocument Is Nothing)
         End With
 
     End Sub

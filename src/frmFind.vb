@@ -75,7 +75,7 @@ Public Class frmFind
 
     End Sub
 
-    Private Sub cmdFindNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFind.Click
+    Private Sub btnFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFind.Click
         If txtFind.Text = "" Then
             MessageBox.Show("You must type in the text you want to find.", "Find?", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
@@ -451,7 +451,7 @@ Public Class frmFind
         If msg.Msg = WM_KEYDOWN OrElse msg.Msg = WM_SYSKEYDOWN Then
             Select Case keyData
                 Case Keys.F3
-                    cmdFindNext_Click(Me, Nothing)
+                    btnFind_Click(Me, Nothing)
                     Return True
             End Select
         End If

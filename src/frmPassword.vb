@@ -1,7 +1,7 @@
 Imports System.Drawing.Drawing2D
 
 Public Class frmPassword
-   Public Sub New(ByVal _enterMode As Mode)
+   Public Sub New(ByVal enterMode As Mode)
       MyBase.New()
 
       _Mode = Mode.SetupPass
@@ -11,7 +11,7 @@ Public Class frmPassword
 
       'Add any initialization after the InitializeComponent() call
 
-      _Mode = _enterMode
+      _Mode = enterMode
    End Sub
 
    Enum Mode
@@ -21,12 +21,12 @@ Public Class frmPassword
 
    Dim _Mode As Mode
 
-   Private Sub OK_Clicked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+   Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
       If _Mode = Mode.SetupPass Then
-         Dim tb As String = tbNew.Text.Trim
+         Dim sPassword As String = tbNew.Text.Trim
          ' Both entries are trimmed, so leading and trailing spaces never count. On mismatch
          ' DialogResult stays unset and the dialog stays open.
-         If Not tb = tbConfirm.Text.Trim Then
+         If Not sPassword = tbConfirm.Text.Trim Then
             tbNew.Clear()
             tbConfirm.Clear()
             MessageBox.Show("The password was not correctly confirmed." & vbNewLine _
@@ -42,7 +42,7 @@ Public Class frmPassword
       End If
    End Sub
 
-   Private Sub Setup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+   Private Sub frmPassword_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
       If Not _Mode = Mode.CheckPass Then 'handles form set up for Password setup
          lblPass.Text = "New password:"
          lblConfirm.Text = "Confirm password:"
@@ -76,14 +76,14 @@ Public Class frmPassword
 
    ''' <summary>
    ''' Enter confirms in tbConfirm, and in tbNew only when it is the one box (CheckPass), so in
-   ''' SetupPass the match check waits for the confirmation. OK_Clicked never reads the Nothing
+   ''' SetupPass the match check waits for the confirmation. btnOK_Click never reads the Nothing
    ''' EventArgs.
    ''' </summary>
    Private Sub tbConfirm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) _
    Handles tbNew.KeyDown, tbConfirm.KeyDown
       Select Case e.KeyCode
          Case Keys.Enter
-            If sender Is tbConfirm OrElse _Mode = Mode.CheckPass Then OK_Clicked(Me, Nothing)
+            If sender Is tbConfirm OrElse _Mode = Mode.CheckPass Then btnOK_Click(Me, Nothing)
       End Select
    End Sub
 End Class

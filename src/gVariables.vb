@@ -235,11 +235,11 @@ Module gVariables
     DecryptedText = Encoding.UTF8.GetString(output)
 
     'Undo the escaping that EncryptString did
-    Return DecrToSQL(DecryptedText).Replace("''", "'").Replace("\\", "\")
+    Return StripNulls(DecryptedText).Replace("''", "'").Replace("\\", "\")
   End Function
 
   ' strip null characters
-  Public Function DecrToSQL(ByVal str As String) As String
+  Public Function StripNulls(ByVal str As String) As String
     Dim NullLoc As Integer
 
     Dim HandleResult As String
@@ -254,7 +254,7 @@ Module gVariables
         HandleResult = Left(HandleResult, NullLoc - 1) & Right(HandleResult, Len(HandleResult) - NullLoc)
       End If
     Loop
-    DecrToSQL = HandleResult
+    StripNulls = HandleResult
   End Function
 
 #End Region
