@@ -171,8 +171,8 @@ Public Class CodeLibMySQLVS
         Dim sName As String = arrFont(1)
         ' CInt rounds the size to a whole number ("10.5" becomes 10). Units, style and charset are
         ' dropped, so the font is always regular and measured in points.
-        Dim dSize As Decimal = CInt(arrFont(3))
-        Return New Font(sName, CSng(Math.Round(dSize)))
+        Dim dSize As Single = CInt(arrFont(3))
+        Return New Font(sName, dSize)
     End Function
 
     Private Sub InitTreeView()
@@ -277,9 +277,7 @@ Public Class CodeLibMySQLVS
                 OdbcComm.Dispose()
                 OdbcComm = New OdbcCommand("SET GLOBAL sort_buffer_size=4194296", OdbcConn)
                 OdbcComm.ExecuteNonQuery()
-                With OdbcComm
-                    .Dispose()
-                End With
+                OdbcComm.Dispose()
                 bChanged = True
             End If
             OdbcComm.Dispose()
@@ -288,14 +286,12 @@ Public Class CodeLibMySQLVS
             If bChanged Then
                 ' A global value only reaches sessions opened after it is set, so the connection
                 ' is reopened to pick up the new buffers.
-                With OdbcConn
-                    .Close()
-                End With
+                OdbcConn.Close()
                 OdbcConn = New OdbcConnection(strProvider)
                 OdbcConn.Open()
             End If
         Catch ex As Exception
-            MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         ' The login dialog runs even if opening or tuning the connection failed above. The return
         ' value reflects only the dialog.
@@ -333,7 +329,7 @@ Public Class CodeLibMySQLVS
                 OdbcReader = OdbcComm.ExecuteReader(CommandBehavior.Default)
             Catch ex As Exception
                 ' There is no reader to read the tables from, so none are opened.
-                MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 OdbcComm.Dispose()
                 Exit Sub
             End Try
@@ -360,8 +356,8 @@ Public Class CodeLibMySQLVS
             arrTables = Nothing
             If CBool(GetSetting(AppName, "Settings", "SaveState", "False")) Then
                 CheckSavedState()
-                sStateID = GetSetting(AppName, "Settings", "StateID_MySQL", "0").ToString
-                sStateDB = GetSetting(AppName, "Settings", "StateDB_MySQL", "").ToString
+                sStateID = GetSetting(AppName, "Settings", "StateID_MySQL", "0")
+                sStateDB = GetSetting(AppName, "Settings", "StateDB_MySQL", "")
                 ' "0" with an empty DB is what the control writes on dispose when no item node was
                 ' selected, so it means "start at the root".
                 If sStateID = "0" AndAlso sStateDB = "" Then
@@ -462,7 +458,7 @@ Public Class CodeLibMySQLVS
             End While
             OdbcReader.Close()
         Catch ex As Exception
-            MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         OdbcComm.Dispose()
         cTabPage.lvRoot.BeginUpdate()
@@ -581,7 +577,7 @@ Public Class CodeLibMySQLVS
                 OdbcReader.Close()
                 OdbcComm.Dispose()
             Catch ex As Exception
-                MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
             For Each tnChild As TreeNode In tnSelected.Nodes
                 AddChildToLV(tnChild.Text, CInt(tnChild.Tag))
@@ -670,7 +666,7 @@ Public Class CodeLibMySQLVS
         If e.Node.Tag Is Nothing Then
             e.Node.ImageIndex = 14
             e.Node.SelectedImageIndex = 14
-        ElseIf CInt(e.Node.Tag) = 0 Then
+        ElseIf CInt(e.Node.Tag) = BeginNodeTag Then
             e.Node.ImageIndex = 0
             e.Node.SelectedImageIndex = 0
         ElseIf e.Node.LastNode Is Nothing Then
@@ -686,7 +682,7 @@ Public Class CodeLibMySQLVS
         If e.Node.Tag Is Nothing Then
             e.Node.ImageIndex = 14
             e.Node.SelectedImageIndex = 14
-        ElseIf CInt(e.Node.Tag) = 0 Then
+        ElseIf CInt(e.Node.Tag) = BeginNodeTag Then
             e.Node.ImageIndex = 0
             e.Node.SelectedImageIndex = 0
         ElseIf e.Node.LastNode Is Nothing Then
@@ -815,7 +811,7 @@ Public Class CodeLibMySQLVS
                 Try
                     tvCodeItems.SelectedNode = CType(curTabPage.CurNodeKeys(CStr(.Tag)), TreeNode)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
             End With
         End If
@@ -845,11 +841,10 @@ Public Class CodeLibMySQLVS
             If Not ConnectAndLogin() Then Exit Sub
         End If
         Dim frm As New frmOpen
-        Dim bOpened As Boolean
         frm.ListView1.SmallImageList = imageList2
         frm.ShowDialog()
         For w As Integer = 0 To (frm.ReturnValues.Count - 1)
-            bOpened = Me.Open(frm.ReturnValues(w).ToString, True)
+            Me.Open(frm.ReturnValues(w).ToString, True)
         Next
         frm.Dispose()
     End Sub

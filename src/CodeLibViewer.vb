@@ -166,7 +166,7 @@ Public Class CodeLibViewer
                     Try
                         System.IO.File.Copy(lv.SelectedItems.Item(i).Text, fullpath, True)
                     Catch ex As Exception
-                        MessageBox.Show(ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End Try
                 Else
                     ' ExtractFile opens a new reader on the shared connection, so any reader still
@@ -239,7 +239,7 @@ Public Class CodeLibViewer
     Private Sub DeleteFile(Optional ByVal SelectedItem As Integer = 0)
         gVariables.fileLVI = Nothing
         Dim sql_query(4) As String
-        sql_query(0) = "DELETE FROM `Files" 'BackQ Renamed
+        sql_query(0) = "DELETE FROM `Files"
         sql_query(1) = gVariables.strMDB
         sql_query(2) = "` WHERE ID="
         ' The index is into SelectedItems, not Items, so it must match the caller's current
@@ -300,9 +300,7 @@ Public Class CodeLibViewer
             cht = New ICSharpCode.TextEditor.TextAreaClipboardHandler(tacCode.ActiveTextAreaControl.TextArea)
             cht.Copy(sender, e)
         Catch ex As System.ArgumentOutOfRangeException
-            Dim ae As ArgumentOutOfRangeException
-            ae = CType(ex, ArgumentOutOfRangeException)
-            MessageBox.Show(ae.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
 
@@ -312,9 +310,7 @@ Public Class CodeLibViewer
             cht = New ICSharpCode.TextEditor.TextAreaClipboardHandler(tacCode.ActiveTextAreaControl.TextArea)
             cht.SelectAll(sender, e)
         Catch ex As System.ArgumentOutOfRangeException
-            Dim ae As ArgumentOutOfRangeException
-            ae = CType(ex, ArgumentOutOfRangeException)
-            MessageBox.Show(ae.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
 
     End Sub

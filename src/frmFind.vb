@@ -189,8 +189,7 @@ Public Class frmFind
         ElseIf WholeWord = True Then
             Options = RichTextBoxFinds.WholeWord
         Else
-            ' Nothing converts to zero, the same as RichTextBoxFinds.None.
-            Options = Nothing
+            Options = RichTextBoxFinds.None
         End If
 
         If Mode = "Replace" Then
@@ -290,7 +289,6 @@ Public Class frmFind
                 iWrapStart = Math.Min(txtBox.Document.TextLength, Math.Max(0, Index))
                 iWrapEnd = Math.Min(txtBox.Document.TextLength, iWrapStart + SearchText.Length)
 
-                txtBox.ActiveTextAreaControl.Document.OffsetToPosition(iWrapEnd)
                 txtBox.ActiveTextAreaControl.Caret.Position = txtBox.Document.OffsetToPosition(iWrapEnd)
 
                 If WholeWord Then
@@ -330,7 +328,6 @@ Public Class frmFind
                         ' replacement where the match was.
                         txtBox.ActiveTextAreaControl.SelectionManager.RemoveSelectedText()
                         txtBox.Document.Insert(iWrapStart, txtReplace.Text)
-                        txtBox.ActiveTextAreaControl.Document.OffsetToPosition(iWrapStart + txtReplace.Text.Length)
                     End If
                 End If
 
@@ -340,7 +337,6 @@ Public Class frmFind
             iStart = Math.Min(txtBox.Document.TextLength, Math.Max(0, Index))
             iEnd = Math.Min(txtBox.Document.TextLength, iStart + SearchText.Length)
 
-            txtBox.ActiveTextAreaControl.Document.OffsetToPosition(iEnd)
             ' Moving the caret to the match end is what advances the next pass.
             txtBox.ActiveTextAreaControl.Caret.Position = txtBox.Document.OffsetToPosition(iEnd)
 
@@ -374,7 +370,6 @@ Public Class frmFind
             txtBox.BeginUpdate()
             txtBox.ActiveTextAreaControl.SelectionManager.RemoveSelectedText()
             txtBox.Document.Insert(iStart, txtReplace.Text)
-            Dim NewPos As Point = txtBox.ActiveTextAreaControl.Document.OffsetToPosition(iStart + txtReplace.Text.Length)
             txtBox.EndUpdate()
         End If
 

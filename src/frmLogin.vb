@@ -32,7 +32,7 @@ Public Class frmLogin
             OdbcReader.Close()
             OdbcComm.Dispose()
         Catch ex As Exception
-            MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End Try
 

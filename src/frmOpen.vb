@@ -39,7 +39,7 @@ Public Class frmOpen
         ' Every selected row is returned, not only the focused one; a focused row with an empty
         ' name returns nothing.
         If ListView1.FocusedItem IsNot Nothing AndAlso ListView1.FocusedItem.SubItems(0).Text <> "" Then
-            For i As Integer = 0 To ListView1.SelectedItems.Count - 1 Step 1
+            For i As Integer = 0 To ListView1.SelectedItems.Count - 1
                 _RetVal.Add(ListView1.SelectedItems(i).Text)
             Next
             Me.Close()
@@ -67,13 +67,10 @@ Public Class frmOpen
 
         gVariables.OdbcReader = gVariables.OdbcComm.ExecuteReader()
         Dim li As ListViewItem
-        Dim lsi As ListViewItem.ListViewSubItem
-        Dim ls As String
 
         While gVariables.OdbcReader.Read
             li = Me.ListView1.Items.Add(gVariables.OdbcReader("TableName").ToString)
-            ls = gVariables.OdbcReader("LastOpenTime").ToString
-            lsi = li.SubItems.Add(ls)
+            li.SubItems.Add(gVariables.OdbcReader("LastOpenTime").ToString)
             li.SubItems.Add(gVariables.OdbcReader("CreateTime").ToString)
 
             ' A NULL bCheck would make CBool throw, so the column must always hold a value.

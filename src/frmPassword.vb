@@ -57,8 +57,7 @@ Public Class frmPassword
          ' Stacks below lblMsg: 8 + 26 + 10 puts lblPass at 44 and tbNew at 41.
          lblPass.Top = lblMsg.Top + lblMsg.Height + 10
          tbNew.Top = lblPass.Top - 3
-         Dim _lblPwNewLeft As Integer = lblPass.Left + lblPass.Width + 3
-         tbNew.Left = _lblPwNewLeft
+         tbNew.Left = lblPass.Left + lblPass.Width + 3
          tbNew.Width += 30
       End If
    End Sub

@@ -164,7 +164,7 @@ Module gVariables
       'Convert the encrypted data to base 64 string
       output = objMemStream.ToArray
     Catch oErr As Exception
-      MessageBox.Show(oErr.Message.ToString)
+      MessageBox.Show(oErr.Message)
     Finally
       objMemStream.Close()
       objCryptStream.Close()
@@ -225,7 +225,7 @@ Module gVariables
 
       objCryptStream.Read(output, 0, output.Length)
     Catch oErr As Exception
-      MessageBox.Show(oErr.Message.ToString)
+      MessageBox.Show(oErr.Message)
     Finally
       objMemStream.Close()
       objCryptStream.Close()
