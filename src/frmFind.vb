@@ -37,6 +37,9 @@ Public Class frmFind
 
     Private tacCode As ICSharpCode.TextEditor.TextEditorControl
 
+    ' Only ASCII letters and digits count as word characters for the whole-word test.
+    Private Const WordCharacter As String = "[A-Za-z0-9]"
+
     ''' <summary>
     ''' "Notes" selects rtbNotes and any other value selects tacCode. Load reads it, so set it
     ''' before the form is shown.
@@ -240,8 +243,7 @@ Public Class frmFind
 
         Dim Index As Integer
         Dim m As Match
-        ' Only ASCII letters and digits count as word characters for the whole-word test.
-        Dim regex As Regex = New Regex("[A-Za-z0-9]", RegexOptions.Compiled)
+        Dim regex As Regex = New Regex(WordCharacter, RegexOptions.Compiled)
         Dim iStart As Integer
         Dim iEnd As Integer
         Dim iWrapStart As Integer
@@ -427,10 +429,10 @@ Public Class frmFind
                              ByVal MatchCase As Boolean, _
                              ByVal WholeWord As Boolean)
 
-        ' Match Case and Match Whole Word hold as in Find, where only ASCII letters and digits are
-        ' word characters. Assigning Text replaces the whole document in one step.
+        ' Match Case and Match Whole Word hold as in Find, with the same word characters.
+        ' Assigning Text replaces the whole document in one step.
         Dim pattern As String = Regex.Escape(SearchText)
-        If WholeWord Then pattern = "(?<![A-Za-z0-9])" & pattern & "(?![A-Za-z0-9])"
+        If WholeWord Then pattern = "(?<!" & WordCharacter & ")" & pattern & "(?!" & WordCharacter & ")"
         txtBox.Text = Regex.Replace(txtBox.Text, pattern, Function(m As Match) ReplaceText, If(MatchCase, RegexOptions.None, RegexOptions.IgnoreCase))
     End Sub
 
